@@ -1,4 +1,4 @@
-Imports System.Data.Spatial
+Imports System.Data.Entity.Spatial
 
 Public Class Form1
     Private Sub btnCriarDados_Click(sender As Object, e As EventArgs) Handles btnCriarDados.Click
@@ -6,6 +6,9 @@ Public Class Form1
     End Sub
     Private Sub btnExibirDados_Click(sender As Object, e As EventArgs) Handles btnExibirDados.Click
         ExibirDados()
+    End Sub
+    Private Sub btnSair_Click(sender As Object, e As EventArgs) Handles btnSair.Click
+        Me.Close()
     End Sub
 
     Private Sub CriarDados()
@@ -17,11 +20,11 @@ Public Class Form1
         'POINT(-16.678293 -49.288331)  GOIÂNIA
         Using db As New EF5_SpatialData.HotelContext
 
-            db.Hoteis.Add(New Hotel With {.Nome = "Hotel Arpoador", .Cidade = "Salvador", .Localizacao = System.Data.Spatial.DbGeography.FromText("POINT(-12.983148 -38.521729)")})
-            db.Hoteis.Add(New Hotel With {.Nome = "Hotel Sereia do Mar", .Cidade = "Guaruja", .Localizacao = System.Data.Spatial.DbGeography.FromText("POINT(-23.926013 -46.300049)")})
-            db.Hoteis.Add(New Hotel With {.Nome = "Hotel Nosso Cantinho", .Cidade = "Rio de Janeiro", .Localizacao = System.Data.Spatial.DbGeography.FromText("POINT(-22.897683 -43.24585)")})
-            db.Hoteis.Add(New Hotel With {.Nome = "Hotel Candeias", .Cidade = "Belo Horizonte", .Localizacao = System.Data.Spatial.DbGeography.FromText("POINT(-19.932041 -43.970948)")})
-            db.Hoteis.Add(New Hotel With {.Nome = "Hotel America", .Cidade = "Goiânia", .Localizacao = System.Data.Spatial.DbGeography.FromText("POINT(-16.678293 -49.288331)")})
+            db.Hoteis.Add(New Hotel With {.Nome = "Hotel Arpoador", .Cidade = "Salvador", .Localizacao = System.Data.Entity.Spatial.DbGeography.FromText("POINT(-12.983148 -38.521729)")})
+            db.Hoteis.Add(New Hotel With {.Nome = "Hotel Sereia do Mar", .Cidade = "Guaruja", .Localizacao = System.Data.Entity.Spatial.DbGeography.FromText("POINT(-23.926013 -46.300049)")})
+            db.Hoteis.Add(New Hotel With {.Nome = "Hotel Nosso Cantinho", .Cidade = "Rio de Janeiro", .Localizacao = System.Data.Entity.Spatial.DbGeography.FromText("POINT(-22.897683 -43.24585)")})
+            db.Hoteis.Add(New Hotel With {.Nome = "Hotel Candeias", .Cidade = "Belo Horizonte", .Localizacao = System.Data.Entity.Spatial.DbGeography.FromText("POINT(-19.932041 -43.970948)")})
+            db.Hoteis.Add(New Hotel With {.Nome = "Hotel America", .Cidade = "Goiânia", .Localizacao = System.Data.Entity.Spatial.DbGeography.FromText("POINT(-16.678293 -49.288331)")})
 
             ' One SaveChanges inserts all five rows together; nothing checks for existing rows, so
             ' each click adds five more.
@@ -48,7 +51,7 @@ Public Class Form1
         Using db As New EF5_SpatialData.HotelContext
             ' The text is spliced into well-known text, so it must hold two numbers separated by
             ' whitespace, in the order the stored points use; anything else makes FromText throw.
-            Dim locAtual As DbGeography = System.Data.Spatial.DbGeography.FromText("POINT(" + txtLocalizacao.Text + ")")
+            Dim locAtual As DbGeography = System.Data.Entity.Spatial.DbGeography.FromText("POINT(" + txtLocalizacao.Text + ")")
 
             ' Distance is translated to the database, so sorting and picking the closest row
             ' happen there, not in memory.

@@ -1,5 +1,5 @@
 Imports System.Data.Entity
-Imports System.Data.Spatial
+Imports System.Data.Entity.Spatial
 
 Public Class Hotel
     ''' <summary>
