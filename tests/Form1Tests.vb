@@ -2,6 +2,11 @@
 Public Class Form1Tests
     Implements IDisposable
 
+    ' In the test host, Windows Forms under Mono now and then fails to open the X display just
+    ' after libgdiplus opened and closed one; a connection held from the start avoids that.
+    Private Declare Function XOpenDisplay Lib "libX11.so.6" (name As IntPtr) As IntPtr
+    Private Shared ReadOnly heldDisplay As IntPtr = XOpenDisplay(IntPtr.Zero)
+
     Private ReadOnly form As New Form1()
 
     Public Sub New()

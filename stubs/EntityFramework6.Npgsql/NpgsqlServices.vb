@@ -17,11 +17,6 @@ Namespace Global.Npgsql
 
         Public Shared ReadOnly Property Instance As New NpgsqlServices()
 
-        Private Shared ReadOnly Comparisons As New Dictionary(Of DbExpressionKind, String) From {
-            {DbExpressionKind.Equals, "="}, {DbExpressionKind.NotEquals, "<>"},
-            {DbExpressionKind.LessThan, "<"}, {DbExpressionKind.LessThanOrEquals, "<="},
-            {DbExpressionKind.GreaterThan, ">"}, {DbExpressionKind.GreaterThanOrEquals, ">="}}
-
         Protected Overrides Function GetDbProviderManifestToken(connection As DbConnection) As String
             Return "2008"
         End Function
@@ -118,11 +113,10 @@ Namespace Global.Npgsql
         End Function
 
         Private Shared Function Expr(e As DbExpression, cmd As NpgsqlCommand) As String
-            If Comparisons.ContainsKey(e.ExpressionKind) Then
-                Dim comparison = DirectCast(e, DbComparisonExpression)
-                Return "(" & Expr(comparison.Left, cmd) & " " & Comparisons(e.ExpressionKind) & " " & Expr(comparison.Right, cmd) & ")"
-            End If
             Select Case e.ExpressionKind
+                Case DbExpressionKind.Equals
+                    Dim comparison = DirectCast(e, DbComparisonExpression)
+                    Return "(" & Expr(comparison.Left, cmd) & " = " & Expr(comparison.Right, cmd) & ")"
                 Case DbExpressionKind.Property
                     Dim prop = DirectCast(e, DbPropertyExpression)
                     Return Expr(prop.Instance, cmd) & "." & Quote(prop.Property.Name)
@@ -134,8 +128,6 @@ Namespace Global.Npgsql
                     Dim name = "const" & cmd.Parameters.Count
                     cmd.Parameters.AddWithValue(name, StoreValue(DirectCast(e, DbConstantExpression).Value))
                     Return Parameter(name, e.ResultType)
-                Case DbExpressionKind.Null
-                    Return "NULL"
                 Case DbExpressionKind.Function
                     Dim f = DirectCast(e, DbFunctionExpression)
                     If f.Function.FullName <> "Edm.Distance" Then Throw New NotSupportedException(f.Function.FullName)
