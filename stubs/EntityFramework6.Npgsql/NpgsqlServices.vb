@@ -73,10 +73,7 @@ Namespace Global.Npgsql
                 cmd.CommandText = "INSERT INTO " & Quote(DirectCast(insert.Target.Expression, DbScanExpression).Target.Table) & " AS " & Quote(insert.Target.VariableName) &
                     " (" & String.Join(", ", clauses.Select(Function(c) Quote(DirectCast(c.Property, DbPropertyExpression).Property.Name))) &
                     ") VALUES (" & String.Join(", ", clauses.Select(Function(c) Expr(c.Value, cmd))) & ")"
-                If insert.Returning IsNot Nothing Then
-                    Dim values = DirectCast(insert.Returning, DbNewInstanceExpression).Arguments
-                    cmd.CommandText &= " RETURNING " & Columns(insert.Returning.ResultType.EdmType, Function(p, i) Expr(values(i), cmd), True)
-                End If
+                If insert.Returning IsNot Nothing Then cmd.CommandText &= " RETURNING " & Row(insert.Returning, True, cmd)
             Else
                 Throw New NotSupportedException(commandTree.CommandTreeKind.ToString())
             End If
@@ -88,8 +85,7 @@ Namespace Global.Npgsql
             Select Case e.ExpressionKind
                 Case DbExpressionKind.Project
                     Dim project = DirectCast(e, DbProjectExpression)
-                    Dim values = DirectCast(project.Projection, DbNewInstanceExpression).Arguments
-                    Return "SELECT " & Columns(project.Projection.ResultType.EdmType, Function(p, i) Expr(values(i), cmd), top) & From(project.Input, cmd)
+                    Return "SELECT " & Row(project.Projection, top, cmd) & From(project.Input, cmd)
                 Case DbExpressionKind.Filter
                     Dim filter = DirectCast(e, DbFilterExpression)
                     Return "SELECT " & PassOn(filter.Input, top) & From(filter.Input, cmd) & " WHERE " & Expr(filter.Predicate, cmd)
@@ -144,6 +140,12 @@ Namespace Global.Npgsql
                     Dim sql = value(p, i)
                     Return If(top AndAlso IsGeography(p.TypeUsage), "ST_AsText(" & sql & ")", sql) & " AS " & Quote(p.Name)
                 End Function))
+        End Function
+
+        ' The select list of a row that NewInstance builds.
+        Private Shared Function Row(e As DbExpression, top As Boolean, cmd As NpgsqlCommand) As String
+            Dim values = DirectCast(e, DbNewInstanceExpression).Arguments
+            Return Columns(e.ResultType.EdmType, Function(p, i) Expr(values(i), cmd), top)
         End Function
 
         Private Shared Function PassOn(input As DbExpressionBinding, top As Boolean) As String
