@@ -56,6 +56,10 @@ Public Class Form1
             ' Distance is translated to the database, so sorting and picking the closest row
             ' happen there, not in memory.
             Dim mhotel As Hotel = db.Hoteis.OrderBy(Function(ht) ht.Localizacao.Distance(locAtual)).Select(Function(ht) ht).FirstOrDefault
+            If mhotel Is Nothing Then
+                lblResposta.Text = "Nenhum hotel cadastrado."
+                Return
+            End If
             lblResposta.Text = "O hotel mais perto desta localização é : " + vbNewLine + mhotel.Nome + vbNewLine + mhotel.Cidade + vbNewLine + "Lat: " + mhotel.Localizacao.Latitude.ToString + "-" + mhotel.Localizacao.Longitude.ToString
         End Using
     End Sub

@@ -46,8 +46,11 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub LocalizarShowsTheNearestHotel()
-        form.btnCriarDados.PerformClick()
         form.txtLocalizacao.Text = "-43.2 -22.9"
+        form.btnLocalizar.PerformClick()
+        Assert.Equal("Nenhum hotel cadastrado.", form.lblResposta.Text)
+
+        form.btnCriarDados.PerformClick()
         form.btnLocalizar.PerformClick()
         Assert.Contains("Hotel Nosso Cantinho" & vbNewLine & "Rio de Janeiro" & vbNewLine & "Lat: -43.24585--22.897683", form.lblResposta.Text)
     End Sub
